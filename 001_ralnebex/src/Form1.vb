@@ -27,6 +27,7 @@ Public Class Form1
                     End
             End Select
         End While
+        szNickname = dc_getUserNickname(szUser)
         ' This is checked before the key step, so when it is set the app closes without showing
         ' key messages or notes.
         If dc_isClose() Then
@@ -88,7 +89,6 @@ Public Class Form1
         ' Load runs before Shown, so szUser is set before dc_saveUser uses it.
         szUser = Environment.UserName
         szMachen = Environment.MachineName
-        szNickname = dc_getUserNickname(szUser)
     End Sub
 
     Private Sub mainMenuExit_Click(sender As System.Object, e As System.EventArgs) Handles mainMenuExit.Click
@@ -182,7 +182,7 @@ Public Class Form1
             Dim frm As New frmCloseing
             frm.Createfrm(Me)
             Try
-                Process.Start(My.Application.Info.DirectoryPath & "\ralnebexreloader.exe")
+                Process.Start(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralnebexreloader.exe"))
             Catch ex As Exception
                 MsgBox("付箋自動更新中です。５分後に手動で起動してください。", vbInformation, "付箋自動更新")
             End Try

@@ -331,8 +331,9 @@ Partial Class frmFusen
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmFusen"
+        Me.ShowInTaskbar = False
         Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Show
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "Fusen"
         Me.ContextMenuStrip1.ResumeLayout(False)
         Me.ResumeLayout(False)

@@ -29,6 +29,7 @@ Module DataControl
         Dim view As Boolean
         Dim deleteflag As Boolean
         Dim seq As Integer
+        Dim frm As Object
 
         Public Sub init()
             id = 0
@@ -108,6 +109,7 @@ Module DataControl
             view = st.view
             deleteflag = st.deleteflag
             seq = st.seq
+            frm = st.frm
         End Sub
     End Structure
 
@@ -647,7 +649,7 @@ EXCEPTION:
 
                     ck = False
                     For Each stname In user
-                        If stname = stuser Then
+                        If stname.StartsWith(stuser & ",") Then
                             ck = True
                             Exit For
                         End If

@@ -36,7 +36,7 @@ Public Class Form1
             Exit Sub
         End If
         Try
-            Dim newexcel As Process = System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\ralnebex.exe")
+            Dim newexcel As Process = System.Diagnostics.Process.Start(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralnebex.exe"))
         Catch ex As Exception
             MsgBox("付箋を起動できません。手動で起動してください。", MsgBoxStyle.Information, "付箋自動更新")
         End Try

@@ -2264,7 +2264,9 @@ L0:
     '初期化ファイル関連
     Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
     Declare Function ExitWindowsEx Lib "user32" Alias "ExitWindowsEx" (ByVal uFlags As Long, ByVal dwReserved As Long) As Long                                     'Windows終了
-    Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Long)                                   '時間指定で止める
+    Sub Sleep(ByVal dwMilliseconds As Long)                                   '時間指定で止める
+        System.Threading.Thread.Sleep(CInt(dwMilliseconds))
+    End Sub
     Declare Function GetAsyncKeyState Lib "user32" (ByVal nVirtKey As Integer) As Integer
     '税区分
     Public Const C_TAX_OUT As Integer = 0   '外税
