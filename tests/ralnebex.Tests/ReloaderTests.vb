@@ -27,6 +27,9 @@ Public Class ReloaderTests
             Sql("UPDATE remoteflag SET closeflag = 0")
             Assert.That(p.WaitForExit(15000), "the reloader did not end once the flag was cleared")
             Assert.That(Pump(Function() Running(notes).Count > 0, 5), "the notes program was not started")
+            ' Still up a moment later: it found its assemblies and made its forms.
+            Thread.Sleep(3000)
+            Assert.That(Running(notes), [Is].Not.Empty)
         Finally
             For Each id As Integer In Running(notes)
                 Process.GetProcessById(id).Kill()

@@ -51,10 +51,13 @@ Public Class StartTests
         Try
             ' The message's title is myName; xdotool is given its ASCII part.
             Assert.That(Pump(Function()
-                                 window = Xdotool("search --name Beltezo").Trim()
+                                 window = Xdotool("search --onlyvisible --name Beltezo").Trim()
                                  Return window.Length > 0
                              End Function, 30), "no message")
-            Xdotool("windowfocus --sync " & window.Split(CChar(vbLf)).Last() & " key Tab space")
+            ' Mono's message box centres its two 86-pixel buttons, 5 apart, 22 pixels above its bottom.
+            Dim v As Dictionary(Of String, Integer) = Xdotool("getwindowgeometry --shell " & window.Split(CChar(vbLf)).Last()).
+                Split(CChar(vbLf)).Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) CInt(l.Split("="c)(1)))
+            Xdotool(String.Format("mousemove {0} {1} click 1", v("X") + (v("WIDTH") - 177) \ 2 + 134, v("Y") + v("HEIGHT") - 22))
             Assert.That(p.WaitForExit(10000), "the program did not end")
             Assert.That(p.ExitCode, [Is].EqualTo(0))
             Assert.That(File.Exists(Path.Combine(dir, "db.ini")), [Is].False)
