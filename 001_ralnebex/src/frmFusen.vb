@@ -195,12 +195,12 @@ Public Class frmFusen
         Dim mp As Point
 
         Select Case m.Msg
-            ' LParam holds the screen point: x in the low 16 bits, y in the high 16 bits.
+            ' LParam holds the screen point: x in the low 16 bits, y in the high 16 bits, each signed.
             Case WM_NCHITTEST
                 'マウスのあるクライアント座標を求める
                 mp = PointToClient( _
-                    New Point(m.LParam.ToInt32 Mod 65536, _
-                              m.LParam.ToInt32 \ 65536))
+                    New Point(CInt((m.LParam.ToInt64 << 48) >> 48), _
+                              CInt((m.LParam.ToInt64 << 32) >> 48)))
 
                 If (mp.X <= ClientRectangle.Right) AndAlso _
                    (mp.X >= ClientRectangle.Left) AndAlso _
@@ -456,6 +456,8 @@ Public Class frmFusen
                         Exit Do
                     End If
                 Loop
+                ' A copy that could not be saved is neither recorded nor counted as sent.
+                If nTimes > 2 Then Continue For
                 ReDim Preserve ast(nSendIndex + 1)
                 ast(nSendIndex).init()
                 ast(nSendIndex).myid = myFusen.id

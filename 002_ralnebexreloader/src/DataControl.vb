@@ -344,7 +344,7 @@ EXCEPTION:
                 & "color=" & xst.color.ToString() & ", " _
                 & " fcolor=" & xst.fcolor.ToString() & ", " _
                 & " alpha=" & xst.alpha.ToString() & ", " _
-                & " zoomfactor=" & xst.zoomfactor.ToString("0.0") & ", " _
+                & " zoomfactor=" & xst.zoomfactor.ToString("0.0#####") & ", " _
                 & " x=" & xst.x.ToString() & ", " _
                 & " y=" & xst.y.ToString() & ", " _
                 & " xres=" & xst.xres.ToString() & ", " _
@@ -368,7 +368,7 @@ EXCEPTION:
                 & xst.color.ToString() & "," _
                 & xst.fcolor.ToString() & "," _
                 & xst.alpha.ToString() & "," _
-                & xst.zoomfactor.ToString("0.0") & "," _
+                & xst.zoomfactor.ToString("0.0#####") & "," _
                 & xst.x.ToString() & "," _
                 & xst.y.ToString() & "," _
                 & xst.xres.ToString() & "," _
@@ -388,6 +388,7 @@ EXCEPTION:
         If dc_saveFusen Then
             If Not bother Then
                 Call dc_appendMemFusen(xst)
+                st.seq = xst.seq
             End If
         End If
 
@@ -425,7 +426,7 @@ EXCEPTION:
 
 
         cnt = 0
-        Do While Not rs.EOF
+        Do While rs IsNot Nothing AndAlso Not rs.EOF
 
             ReDim Preserve st(cnt + 1)
 
@@ -491,7 +492,7 @@ EXCEPTION:
         dbs = New Connection
 
         If Not web_connectionDB(dbs) Then
-            Return False
+            Return True
         End If
 
         For cnt = 0 To recs - 1
@@ -638,7 +639,7 @@ EXCEPTION:
         sql = "SELECT * FROM user"
         rs = dbs.Execute(sql, , 1)
 
-        Do While Not rs.EOF
+        Do While rs IsNot Nothing AndAlso Not rs.EOF
             rf = False
             stuser = CType(rs.Fields("user").Value, String)
 
@@ -703,7 +704,7 @@ EXCEPTION:
         dbs = New Connection
 
         If Not web_connectionDB(dbs) Then
-            Return False
+            Return True
         End If
 
         sql = "INSERT INTO user " _
@@ -745,7 +746,7 @@ EXCEPTION:
             Return ""
         End If
 
-        sql = "SELECT * FROM user where user='" & db_escape(szUser) & "'"
+        sql = "SELECT * FROM user where user='" & db_escape(user) & "'"
 
         rs = dbs.Execute(sql, , 1)
 

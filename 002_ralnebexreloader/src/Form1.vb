@@ -1,8 +1,10 @@
 Imports System.Threading
 Public Class Form1
+    ' Kept by the form, so the mutex is not collected and closed while this copy runs.
+    Private m As Mutex
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim m = New Mutex(False, "ralnebexreloader")
+        m = New Mutex(False, "ralnebexreloader")
         ' With a zero timeout, this copy quits at once if another holds the mutex.
         If Not m.WaitOne(0, False) Then
             m.Close()

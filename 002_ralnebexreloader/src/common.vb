@@ -6,9 +6,9 @@ Imports System.Security.Cryptography
 
 Module common
     ''' <summary>
-    ''' The values are tenths added before Fix: 0 truncates, 0.5 rounds half up and 0.9 raises.
-    ''' Example: 100.3 gives 100, 100 and 101. Fix cuts toward zero, so these meanings hold for
-    ''' amounts of zero or more.
+    ''' Omission and RoundOff are tenths added before Fix: 0 truncates and 0.5 rounds half up;
+    ''' Upvaluation raises any fraction. Example: 100.3 gives 100, 100 and 101. Fix cuts toward
+    ''' zero, so these meanings hold for amounts of zero or more.
     ''' </summary>
     Public Enum FractionalPart As Byte   '小数点以下
         Omission = 0                    '切り捨て
@@ -109,9 +109,11 @@ Module common
     Public Function Cmn_TaxIncluded(ByVal Amount As Decimal, ByVal TaxRate As Double, ByVal FractionalPartValue As FractionalPart) As Decimal
         ' TaxRate is a percent. Example: 1234 at 10% is 1357.4, which gives 1357 with Omission and
         ' RoundOff and 1358 with Upvaluation.
+        If FractionalPartValue = FractionalPart.Upvaluation Then Return Math.Ceiling(CDec(CDbl(Amount) * (1 + TaxRate / 100)))
         Return Fix(CDbl(Amount) * (1 + TaxRate / 100) + FractionalPartValue / 10)
     End Function
     Public Function Cmn_RoundControl(ByVal Amount As Double, ByVal FractionalPartValue As FractionalPart) As Integer
+        If FractionalPartValue = FractionalPart.Upvaluation Then Return Math.Ceiling(CDec(Amount))
         Return Fix(Amount + FractionalPartValue / 10)
     End Function
     ''' <summary>
@@ -167,13 +169,13 @@ Module common
         ret = 0
 
         buf = StrConv(str, vbNarrow)
-        For i = 1 To Len(str)
-            If (Mid(str, i, 1) >= "0") And _
-               (Mid(str, i, 1) <= "9") Then
+        For i = 1 To Len(buf)
+            If (Mid(buf, i, 1) >= "0") And _
+               (Mid(buf, i, 1) <= "9") Then
                 ret = ret * 10
-                ret = ret + Val(Mid(str, i, 1))
+                ret = ret + Val(Mid(buf, i, 1))
             End If
-            If Mid(str, i, 1) = "-" Then
+            If Mid(buf, i, 1) = "-" Then
                 sign = -1
             End If
         Next
@@ -244,7 +246,7 @@ Module common
         End If
         Return b_ON
     End Function
-    Public Sub Com_CutSpace(ByVal buf As String, ByVal str As String)
+    Public Sub Com_CutSpace(ByRef buf As String, ByVal str As String)
         Dim i As Integer
         buf = ""
         For i = 1 To Len(str)
@@ -261,7 +263,8 @@ Module common
         Return Encoding.Default.GetByteCount(str)
     End Function
     ''' <summary>
-    ''' Takes at most l characters and stops as soon as their byte count equals l exactly.
+    ''' Takes at most l characters and stops before a character that would take the byte count
+    ''' past l.
     ''' </summary>
     Public Function Com_LeftB(ByVal str As String, ByVal l As Integer) As String
         Dim i As Integer
@@ -272,6 +275,9 @@ Module common
         buf = ""
         For i = 1 To l
             If i > str.Length Then
+                Exit For
+            End If
+            If len_buf + Encoding.Default.GetByteCount(Mid(str, i, 1)) > l Then
                 Exit For
             End If
             buf = buf + Mid(str, i, 1)
@@ -715,21 +721,21 @@ Module common
     '引数にはシーザー変換前の日付がセットされていること
     Function Cmn_GetWarekiData(ByRef st As ST_DATE) As Boolean
         Dim b_ret As Boolean
-        ' Only indexes 0-3 are read. The letters must match the ones Cmn_GetYMDFromString accepts
-        ' (H, S, T, M).
-        Dim gss() As String = {"M", "T", "S", "H", 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gg() As String = {"明治", "大正", "昭和", "平成", 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gs() As Integer = {1868, 1912, 1926, 1989, 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gy() As Integer = {9, 7, 12, 1, 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gd() As Integer = {8, 30, 25, 8, 30, 31, 30, 31, 31, 30, 31, 30, 31}
+        ' Only indexes 0-4 are read. Cmn_GetYMDFromString accepts the letters of indexes 0-3 (H, S,
+        ' T, M).
+        Dim gss() As String = {"M", "T", "S", "H", "R", 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gg() As String = {"明治", "大正", "昭和", "平成", "令和", 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gs() As Integer = {1868, 1912, 1926, 1989, 2019, 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gy() As Integer = {9, 7, 12, 1, 5, 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gd() As Integer = {8, 30, 25, 8, 1, 31, 30, 31, 31, 30, 31, 30, 31}
         Dim i As Integer
 
         b_ret = True
         ' CDate raises for an impossible date such as month 13, so callers validate with
         ' Cmn_isDate first.
         st.week = Weekday(CDate(Str(st.year) + "/" + Str(st.month) + "/" + Str(st.day)), FirstDayOfWeek.Sunday)
-        For i = 3 To 0 Step -1
-            If ymdcmp(st.year, st.month, st.day, gs(i), gy(i), gd(i)) > 0 Then
+        For i = 4 To 0 Step -1
+            If ymdcmp(st.year, st.month, st.day, gs(i), gy(i), gd(i)) >= 0 Then
                 st.gengo = gg(i)
                 st.gen = gss(i)
                 st.nen = st.year - gs(i) + 1
@@ -745,16 +751,16 @@ Module common
     End Function
     '--
     Function Cmn_GetSeirekiData(ByRef st As ST_DATE) As Boolean
-        Dim gss() As String = {"M", "T", "S", "H", 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gg() As String = {"明治", "大正", "昭和", "平成", 30, 31, 30, 31, 31, 30, 31, 30, 31}
-        Dim gs() As Integer = {1868, 1912, 1926, 1989, 30, 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gss() As String = {"M", "T", "S", "H", "R", 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gg() As String = {"明治", "大正", "昭和", "平成", "令和", 31, 30, 31, 31, 30, 31, 30, 31}
+        Dim gs() As Integer = {1868, 1912, 1926, 1989, 2019, 31, 30, 31, 31, 30, 31, 30, 31}
         Dim i As Integer
         Dim stWork As ST_DATE
         Dim bret As Boolean
 
         stWork = st
         bret = False
-        For i = 3 To 0 Step -1
+        For i = 4 To 0 Step -1
             If gss(i) = stWork.gen Then
                 bret = True
                 stWork.year = gs(i) + stWork.nen - 1
@@ -1071,6 +1077,9 @@ Module common
         Dim dt As Date
         Dim bRet As Boolean
 
+        If Not IsDate(str) Then
+            Return False
+        End If
         dt = CDate(str)
         bRet = False
         st.year = dt.Year
@@ -1099,7 +1108,7 @@ Module common
         st.minute = dt.Minute
         st.second = dt.Second
         bRet = Cmn_isDate(st)
-        Return True
+        Return bRet
 L0:
         Return False
     End Function
@@ -1407,8 +1416,9 @@ L0:
                         ' With bKinsoku, a "。" right after a full row joins that row, so the row
                         ' can reach size + 1 characters.
                         If (bKinsoku = True) Then
-                            If s < Len(str) Then
+                            If s <= Len(str) Then
                                 If Mid(str, s, 1) = "。" Then
+                                    ptr = ptr + Mid(str, s, 1)
                                     s = s + 1
                                 End If
                             End If
@@ -2249,7 +2259,7 @@ L0:
         Resume Next
     End Sub
 
-    Public Declare Function MessageBeep Lib "user32" Alias "MessageBeep" (ByVal wType As Long) As Long
+    Public Declare Function MessageBeep Lib "user32" Alias "MessageBeep" (ByVal wType As Integer) As Integer
     Public Const C_SOUND_PONNE = 0
     Public Const SND_ASYNC = 1
     Public Const SND_LOOP = 8
@@ -2259,11 +2269,11 @@ L0:
     ''' </summary>
     Public Const MB_ICONEXCLAMATION As Long = 48
 
-    Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Long, ByVal lpFileName As String) As Long
-    Declare Function sndPlaySound Lib "winmm.dll" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Long) As Long
+    Public Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Declare Function sndPlaySound Lib "winmm.dll" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
     '初期化ファイル関連
-    Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
-    Declare Function ExitWindowsEx Lib "user32" Alias "ExitWindowsEx" (ByVal uFlags As Long, ByVal dwReserved As Long) As Long                                     'Windows終了
+    Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    Declare Function ExitWindowsEx Lib "user32" Alias "ExitWindowsEx" (ByVal uFlags As Integer, ByVal dwReserved As Integer) As Integer                                     'Windows終了
     Sub Sleep(ByVal dwMilliseconds As Long)                                   '時間指定で止める
         System.Threading.Thread.Sleep(CInt(dwMilliseconds))
     End Sub

@@ -34,6 +34,16 @@ Public Class DataTests
     End Sub
 
     <Test>
+    Public Sub ANoteSavedTwiceIsInsertedOnceAndListedOnce()
+        Dim st As ST_FUSEN = Note(0)
+        st.rtf = "{\rtf1 a}"
+        Assert.That(dc_saveFusen(st, False))
+        Assert.That(dc_saveFusen(st, False))
+        Assert.That(stFusens, [Is].EqualTo(1))
+        Assert.That(Scalar("SELECT COUNT(*) FROM fusen"), [Is].EqualTo(1))
+    End Sub
+
+    <Test>
     Public Sub OutOfRangeLooksFallBackToTheDefaults()
         Dim st As ST_FUSEN = Note(0)
         st.color = 10
@@ -57,10 +67,32 @@ Public Class DataTests
     End Sub
 
     <Test>
+    Public Sub ATableThatCannotBeReadGivesNothing()
+        Sql("RENAME TABLE user TO user_off, sendlist TO sendlist_off")
+        Try
+            Dim users As New ArrayList
+            Dim st() As ST_SENDRIREKI = Nothing
+            Dim read As New Threading.Thread(Sub()
+                                                 dc_getUsers(users)
+                                                 dc_readSendRireki(1, st)
+                                             End Sub)
+            read.IsBackground = True
+            read.Start()
+            Assert.That(read.Join(10000), "the read did not return")
+            Assert.That(users, [Is].Empty)
+        Finally
+            Sql("RENAME TABLE user_off TO user, sendlist_off TO sendlist")
+        End Try
+    End Sub
+
+    <Test>
     Public Sub WithoutTheDatabaseNothingIsReadAndTheCloseFlagIsOff()
         szODBC_PSW = "wrong"
         Assert.That(dc_DBReady(), [Is].EqualTo(-2))
         Assert.That(dc_isClose(), [Is].False)
+        ' Saves answer True for a failure.
+        Assert.That(dc_saveUser(Me_))
+        Assert.That(dc_saveSendRireki({New ST_SENDRIREKI}, 1))
         dc_ResetDataAll(False)
         Assert.That(stFusens, [Is].EqualTo(0))
         szODBC_DB = ""

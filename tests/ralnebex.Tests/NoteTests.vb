@@ -106,6 +106,17 @@ Public Class NoteTests
     End Sub
 
     <Test>
+    Public Sub ANoteAboveTheScreenIsResizedAtItsTopEdge()
+        main = StartNotes()
+        Dim note As frmFusen = NewNote("edge")
+        note.Location = New Point(100, -300)
+        ' The hit test's point on the screen, 9 px below the top: x in the low, y in the high 16 bits.
+        Dim args As Object() = {Message.Create(note.Handle, &H84, IntPtr.Zero, New IntPtr((-291 << 16) Or (200 And &HFFFF)))}
+        GetType(frmFusen).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(note, args)
+        Assert.That(CType(args(0), Message).Result, [Is].EqualTo(New IntPtr(12)))
+    End Sub
+
+    <Test>
     Public Sub DeleteAsksThenDeletesOrClosesAndSaves()
         main = StartNotes()
         Dim kept As frmFusen = NewNote("keep me")
@@ -188,6 +199,19 @@ Public Class NoteTests
         note.menuSend.PerformClick()
         Assert.That(Scalar("SELECT COUNT(*) FROM fusen"), [Is].EqualTo(3))
 
+        ' A copy that cannot be saved is neither recorded nor reported as sent.
+        Answer(Sub(f)
+                   Sql("RENAME TABLE fusen TO fusen_off")
+                   Tick(listed, "alice")(f)
+               End Sub, Press("OK"))
+        Try
+            note.menuSend.PerformClick()
+        Finally
+            Sql("RENAME TABLE fusen_off TO fusen")
+        End Try
+        Assert.That(Scalar("SELECT COUNT(*) FROM sendlist"), [Is].EqualTo(2))
+        Assert.That(Shown.FindAll(Function(s) s = "送信完了!").Count, [Is].EqualTo(1))
+
         ' The receiver's minute timer shows the copy.
         szUser = "alice"
         dc_ResetDataAll(True)
@@ -249,6 +273,7 @@ Public Class NoteTests
         main.mainMenuNick.PerformClick()
         Assert.That(current, [Is].Empty)
         Assert.That(dc_getUserNickname(Me_), [Is].EqualTo("O'Neil\"))
+        Assert.That(dc_getUserNickname("bob"), [Is].EqualTo("Bobby"))
 
         Answer(Tick(New List(Of String), "alice"), Press("OK"))
         NewNote("hi").menuSend.PerformClick()
