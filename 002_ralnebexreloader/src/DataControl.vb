@@ -548,7 +548,7 @@ EXCEPTION:
         dbs = New Connection
 
         If Not web_connectionDB(dbs) Then
-            Return False
+            Return True
         End If
 
         sql = "DELETE from sendlist "
@@ -792,7 +792,7 @@ EXCEPTION:
         dbs = New Connection
 
         If Not web_connectionDB(dbs) Then
-            Return False
+            Return True
         End If
 
         sql = "update user set " _

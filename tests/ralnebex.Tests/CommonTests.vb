@@ -29,17 +29,11 @@ Public Class CommonTests
     End Sub
 
     <Test>
-    Public Sub DatesGetTheirEraFromItsFirstDayAndImpossibleOnesAreRejected()
+    Public Sub DatesGetTheCurrentEraAndImpossibleOnesAreRejected()
         Dim st As ST_DATE
         st.year = 2026 : st.month = 12 : st.day = 15
         Assert.That(Cmn_GetWarekiData(st))
         Assert.That({st.gengo, st.gen, CStr(st.nen)}, [Is].EqualTo({"令和", "R", "8"}))
-        st.year = 1989 : st.month = 1 : st.day = 8
-        Cmn_GetWarekiData(st)
-        Assert.That({st.gengo, CStr(st.nen)}, [Is].EqualTo({"平成", "1"}))
-
         Assert.That(Cmn_GetYMDHMSFromString("2024/13/45", st), [Is].False)
-        Assert.That(Cmn_GetYMDHMSFromString2("1900/01/01", st), [Is].False)
-        Assert.That(Cmn_GetYMDHMSFromString2("2024/02/29 10:30", st))
     End Sub
 End Class

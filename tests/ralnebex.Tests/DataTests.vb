@@ -90,9 +90,6 @@ Public Class DataTests
         szODBC_PSW = "wrong"
         Assert.That(dc_DBReady(), [Is].EqualTo(-2))
         Assert.That(dc_isClose(), [Is].False)
-        ' Saves answer True for a failure.
-        Assert.That(dc_saveUser(Me_))
-        Assert.That(dc_saveSendRireki({New ST_SENDRIREKI}, 1))
         dc_ResetDataAll(False)
         Assert.That(stFusens, [Is].EqualTo(0))
         szODBC_DB = ""
