@@ -29,7 +29,7 @@ Partial Class Form1
         Me.mainMenuAdd = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuRedrow = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuClose = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Ver11ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mainMenuHelp = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuExit = New System.Windows.Forms.ToolStripMenuItem()
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.mainMenuNick = New System.Windows.Forms.ToolStripMenuItem()
@@ -43,7 +43,7 @@ Partial Class Form1
         '
         'ContextMenuStrip1
         '
-        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mainMenuAdd, Me.mainMenuRedrow, Me.mainMenuClose, Me.mainMenuNick, Me.Ver11ToolStripMenuItem, Me.mainMenuExit})
+        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mainMenuAdd, Me.mainMenuRedrow, Me.mainMenuClose, Me.mainMenuNick, Me.mainMenuHelp, Me.mainMenuExit})
         Me.ContextMenuStrip1.Name = "ContextMenuStrip1"
         Me.ContextMenuStrip1.Size = New System.Drawing.Size(261, 194)
         '
@@ -65,11 +65,11 @@ Partial Class Form1
         Me.mainMenuClose.Size = New System.Drawing.Size(260, 28)
         Me.mainMenuClose.Text = "付箋を閉じる"
         '
-        'Ver11ToolStripMenuItem
+        'mainMenuHelp
         '
-        Me.Ver11ToolStripMenuItem.Name = "Ver11ToolStripMenuItem"
-        Me.Ver11ToolStripMenuItem.Size = New System.Drawing.Size(260, 28)
-        Me.Ver11ToolStripMenuItem.Text = "ヘルプ・サポートサイトへ"
+        Me.mainMenuHelp.Name = "mainMenuHelp"
+        Me.mainMenuHelp.Size = New System.Drawing.Size(260, 28)
+        Me.mainMenuHelp.Text = "ヘルプ・サポートサイトへ"
         '
         'mainMenuExit
         '
@@ -109,7 +109,7 @@ Partial Class Form1
     Friend WithEvents mainMenuExit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mainMenuClose As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
-    Friend WithEvents Ver11ToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mainMenuHelp As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mainMenuNick As System.Windows.Forms.ToolStripMenuItem
 
 End Class

@@ -88,7 +88,7 @@ Public Class Form1
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         ' Load runs before Shown, so szUser is set before dc_saveUser uses it.
         szUser = Environment.UserName
-        szMachen = Environment.MachineName
+        szMachine = Environment.MachineName
     End Sub
 
     Private Sub mainMenuExit_Click(sender As System.Object, e As System.EventArgs) Handles mainMenuExit.Click
@@ -161,12 +161,12 @@ Public Class Form1
         '        トレーアイコンが左クリックされたら
         Select Case e.Button
             Case Windows.Forms.MouseButtons.Left
-                Dim summa As Integer
-                For summa = 0 To stFusens - 1
-                    If stFusen(summa).view = True Then
-                        stFusen(summa).frm.meActivte()
+                Dim i As Integer
+                For i = 0 To stFusens - 1
+                    If stFusen(i).view = True Then
+                        stFusen(i).frm.meActivate()
                     End If
-                Next summa
+                Next i
 
         End Select
     End Sub
@@ -194,7 +194,7 @@ Public Class Form1
     End Sub
 
 
-    Private Sub Ver11ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles Ver11ToolStripMenuItem.Click
+    Private Sub mainMenuHelp_Click(sender As System.Object, e As System.EventArgs) Handles mainMenuHelp.Click
         Process.Start("http://fusen-support.example/fusen.html")
     End Sub
 

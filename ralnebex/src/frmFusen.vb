@@ -120,7 +120,7 @@ Public Class frmFusen
 
     End Sub
 
-    Private Sub setScreenCols(ByVal goin As Boolean)
+    Private Sub setScreenCols(ByVal bApplyFontColor As Boolean)
         'バー色
 
         lbltitle.BackColor = myFusen.getBarColor
@@ -128,9 +128,9 @@ Public Class frmFusen
         Me.BackColor = myFusen.getColor
         RichTextBox1.BackColor = myFusen.getColor
 
-        ' When goin is False and the note has RTF, the stored font colour is not applied and the
-        ' colours inside the RTF stay.
-        If myFusen.rtf.Length > 0 And goin = False Then
+        ' When bApplyFontColor is False and the note has RTF, the stored font colour is not applied
+        ' and the colours inside the RTF stay.
+        If myFusen.rtf.Length > 0 And bApplyFontColor = False Then
         Else
             'フォント色
             RichTextBox1.ForeColor = myFusen.getFontColor
@@ -364,7 +364,7 @@ Public Class frmFusen
         resetAutoSave()
     End Sub
 
-    Public Sub meActivte()
+    Public Sub meActivate()
         ' Setting TopMost and clearing it brings the note to the front without keeping it above
         ' other windows.
         Me.TopMost = True

@@ -130,21 +130,21 @@ Module DataControl
                                           Color.FromArgb(255, 0, 0)}
 
     Public szUser As String = System.Environment.UserName
-    Public szMachen As String = System.Environment.MachineName
+    Public szMachine As String = System.Environment.MachineName
     Public szNickname As String = ""
 
     Public stFusens As Int32
     Public stFusen() As ST_FUSEN
     Public stFusensSeq As Int32 = 0
 
-    Private Function web_GetConnectionDBStrig() As String
-        web_GetConnectionDBStrig = szODBC_DB & "user=" & szODBC_USER & ";password=" & szODBC_PSW & ";"
+    Private Function web_GetConnectionDBString() As String
+        web_GetConnectionDBString = szODBC_DB & "user=" & szODBC_USER & ";password=" & szODBC_PSW & ";"
     End Function
 
     Private Function web_connectionDB(ByRef dbs As Connection) As Boolean
         On Error GoTo EXCEPTION
         web_connectionDB = True
-        dbs.ConnectionString = web_GetConnectionDBStrig()
+        dbs.ConnectionString = web_GetConnectionDBString()
         dbs.CursorLocation = CursorLocationEnum.adUseClient
         Call dbs.Open()
         Exit Function
@@ -298,7 +298,7 @@ EXCEPTION:
     End Function
 
 
-    Public Function dc_saveFusen(ByRef st As ST_FUSEN, ByVal bother As Boolean) As Boolean
+    Public Function dc_saveFusen(ByRef st As ST_FUSEN, ByVal bOther As Boolean) As Boolean
         Dim dbs As Connection
         Dim rs As Recordset
         Dim cnt As Int32 = 0
@@ -332,7 +332,7 @@ EXCEPTION:
 
         memo = xst.memo
 
-        If Not bother Then
+        If Not bOther Then
             rtf = "#FE#" & cmn_encodeX(xst.rtf)
         Else
             rtf = "#FF#" & cmn_encode(xst.rtf)
@@ -356,7 +356,7 @@ EXCEPTION:
         Else
             Call Cmn_GetDate(xst.ymd)
 
-            If Not bother Then
+            If Not bOther Then
                 xst.user = szUser
             End If
 
@@ -386,7 +386,7 @@ EXCEPTION:
         End If
 
         If dc_saveFusen Then
-            If Not bother Then
+            If Not bOther Then
                 Call dc_appendMemFusen(xst)
                 st.seq = xst.seq
             End If

@@ -2235,7 +2235,7 @@ L0:
     ''' </summary>
     Sub cmn_log(ByVal str As String)
         Dim fn As String
-        Dim zx As Integer
+        Dim errflag As Integer
         Dim r As ST_DATE = Nothing
 
         Call Cmn_GetDate(r)
@@ -2244,10 +2244,10 @@ L0:
         fn = Cmn_DeleteFileNameInFullPath(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location))
         fn = fn + "\log\" + Format(r.year, "0000") + Format(r.month, "00") + Format(r.day, "00") + ".log"
 
-        zx = 0
+        errflag = 0
         On Error GoTo L0
         FileOpen(1, fn, OpenMode.Append)
-        If zx <> 0 Then
+        If errflag <> 0 Then
 
             Exit Sub
         End If
@@ -2255,7 +2255,7 @@ L0:
         FileClose(1)
         Exit Sub
 L0:
-        zx = 1
+        errflag = 1
         Resume Next
     End Sub
 
