@@ -10,7 +10,6 @@ Public Class Form1
 
 
     Private Sub Form1_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
-        Dim ico1 As System.Drawing.Icon
         Dim ver As FileVersionInfo
 
         'DB初期化
@@ -67,11 +66,8 @@ Public Class Form1
         NotifyIcon1.ContextMenuStrip = ContextMenuStrip1
 
         ' タスクトレイアイコンを変更する 
-        ico1 = My.Resources.fu
-        NotifyIcon1.Icon = ico1
+        NotifyIcon1.Icon = My.Resources.fu
 
-        NotifyIcon1.Visible = True                  ' トレイにアイコン表示
-        NotifyIcon1.ContextMenuStrip = ContextMenuStrip1
         ' The form stays hidden, so the tray icon and its menu are the only way in.
         Me.Hide()
 

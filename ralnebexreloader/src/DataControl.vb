@@ -77,12 +77,12 @@ Module DataControl
             If alpha < 0 Or alpha > 100 Then
                 Return 1.0
             End If
-            Return CDbl(alpha / 100.0)
+            Return alpha / 100.0
         End Function
 
         Public Function getZoomFactor() As Decimal
             If zoomfactor < 0.015625 Or zoomfactor > 64 Then
-                Return CDec(1.0)
+                Return 1D
             End If
             Return CDec(zoomfactor)
         End Function

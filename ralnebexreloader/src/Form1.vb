@@ -16,10 +16,7 @@ Public Class Form1
         NotifyIcon1.Visible = True
         'コンテキストメニュー(右クリック)を指定する
         NotifyIcon1.ContextMenuStrip = ContextMenuStrip1
-        Dim ico As Icon = My.Resources.fu
-        NotifyIcon1.Icon = ico
-        NotifyIcon1.Visible = True
-        NotifyIcon1.ContextMenuStrip = ContextMenuStrip1
+        NotifyIcon1.Icon = My.Resources.fu
         Me.Hide()
         DataControl.dt_readDBIni()
         Me.Timer1.Enabled = True
@@ -38,7 +35,7 @@ Public Class Form1
             Exit Sub
         End If
         Try
-            Dim newexcel As Process = System.Diagnostics.Process.Start(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralnebex.exe"))
+            System.Diagnostics.Process.Start(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralnebex.exe"))
         Catch ex As Exception
             MsgBox("付箋を起動できません。手動で起動してください。", MsgBoxStyle.Information, "付箋自動更新")
         End Try

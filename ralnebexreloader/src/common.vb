@@ -124,31 +124,27 @@ Module common
     ByVal Zeikubun As Integer, ByVal zei As Integer, ByVal Kingaku As Long, _
     ByRef zeigaku As Long, ByRef zeinuki As Long _
     ) As Long
-        Dim zeigaku_d As Double
         Dim zei_d As Double
         Dim kingaku_d As Double
-        Dim zeinuki_d As Double
 
         zei_d = zei
         kingaku_d = Kingaku
-        zeigaku_d = zeigaku
-        zeinuki_d = zeinuki
         Dim zeikomiprice As Long = 0
         Select Case Zeikubun
-            Case 1  '内税　金額表示は税込み額　零れ計算
+            Case C_TAX_IN  '内税　金額表示は税込み額　零れ計算
                 ' Tax-inclusive price: the tax is backed out and truncated. 1000 at 8% is 1000 -
                 ' 925.93 = 74.07, giving tax 74 and net 926.
                 zeigaku = Cmn_RoundControl(kingaku_d - (kingaku_d / ((zei_d / 100) + 1)), FractionalPart.Omission)
                 zeikomiprice = Kingaku
                 zeinuki = Kingaku - zeigaku
-            Case 0 '外税 金額表示は税抜き額　零れ計算
+            Case C_TAX_OUT '外税 金額表示は税抜き額　零れ計算
                 ' Tax-exclusive price: 999 at 10% is 99.9, giving tax 99 and total 1098.
                 ' Cmn_RoundControl returns Integer, so a tax above Integer.MaxValue raises
                 ' OverflowException.
                 zeigaku = Cmn_RoundControl((zei_d / 100) * kingaku_d, FractionalPart.Omission)
                 zeikomiprice = Kingaku + zeigaku
                 zeinuki = Kingaku
-            Case 2
+            Case C_TAX_NONE
                 zeigaku = 0
                 zeikomiprice = Kingaku
                 zeinuki = Kingaku
@@ -302,9 +298,7 @@ Module common
     ''' One point is 20 twips, e.g. 12 gives 240.
     ''' </summary>
     Public Function ptotwip(ByVal val As Integer) As Integer
-        Dim buf As Integer
-        buf = val * 20
-        Return buf
+        Return val * 20
     End Function
     ''' <summary>
     ''' Only the first character is tested; "" returns False.
@@ -386,9 +380,7 @@ Module common
         st.minute = DateAndTime.Minute(Now)
         st.second = DateAndTime.Second(Now)
 
-        Dim bRet As Boolean
-        bRet = Cmn_GetWarekiData(st)
-        Return bRet
+        Return Cmn_GetWarekiData(st)
     End Function
     '取得した時点でのシステム日付（年）取得
     Function Cmn_GetDateYear() As Integer
@@ -699,7 +691,7 @@ Module common
             Return 0
         End If
 
-        If Len(ymd) = WAREKI_MAXINDEX Then
+        If Len(ymd) = 10 Then
             wareki_base(wareki_entry).year = Val(Left(ymd, 4))
             wareki_base(wareki_entry).month = Val(Mid(ymd, 6, 2))
             wareki_base(wareki_entry).day = Val(Right(ymd, 2))
@@ -1075,40 +1067,34 @@ Module common
             Return True
         End If
         Dim dt As Date
-        Dim bRet As Boolean
 
         If Not IsDate(str) Then
             Return False
         End If
         dt = CDate(str)
-        bRet = False
         st.year = dt.Year
         st.month = dt.Month
         st.day = dt.Day
         st.hour = dt.Hour
         st.minute = dt.Minute
         st.second = dt.Second
-        bRet = Cmn_isDate(st)
-        Return bRet
+        Return Cmn_isDate(st)
     End Function
     ''' <summary>
     ''' Any CDate failure returns False and leaves st cleared.
     ''' </summary>
     Function Cmn_GetYMDHMSFromString2(ByVal str As String, ByRef st As ST_DATE) As Boolean
         Dim dt As Date
-        Dim bRet As Boolean
         Cmn_ClearDateStructure(st)
         On Error GoTo L0
         dt = CDate(str)
-        bRet = False
         st.year = dt.Year
         st.month = dt.Month
         st.day = dt.Day
         st.hour = dt.Hour
         st.minute = dt.Minute
         st.second = dt.Second
-        bRet = Cmn_isDate(st)
-        Return bRet
+        Return Cmn_isDate(st)
 L0:
         Return False
     End Function
@@ -1993,8 +1979,7 @@ L0:
         '復号化する
         Dim bytes As Byte() = System.Security.Cryptography.ProtectedData.Unprotect(enc, entropy, System.Security.Cryptography.DataProtectionScope.CurrentUser)
         'バイト型配列を文字列に変換する
-        Dim ret As String = System.Text.Encoding.UTF8.GetString(bytes)
-        Return ret
+        Return System.Text.Encoding.UTF8.GetString(bytes)
 
     End Function
 
