@@ -231,7 +231,6 @@ EXCEPTION:
     Public Function dc_deleteFusen(ByRef st As ST_FUSEN) As Boolean
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
         Dim sql As String = ""
 
         dc_deleteFusen = False
@@ -301,8 +300,6 @@ EXCEPTION:
     Public Function dc_saveFusen(ByRef st As ST_FUSEN, ByVal bOther As Boolean) As Boolean
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
-        Dim ymd As String
         Dim memo As String = ""
         Dim sql As String = ""
         Dim rtf As String = ""
@@ -408,7 +405,6 @@ EXCEPTION:
         Dim dbs As Connection
         Dim rs As Recordset
         Dim cnt As Int32 = 0
-        Dim ymd As String
         Dim sql As String = ""
         Dim rc As Boolean = False
 
@@ -477,9 +473,7 @@ EXCEPTION:
         Dim dbs As Connection
         Dim rs As Recordset
         Dim cnt As Int32 = 0
-        Dim ymd As String
         Dim sql As String = ""
-        Dim rc As Boolean = False
 
         If recs <= 0 Then
             Return True
@@ -539,7 +533,6 @@ EXCEPTION:
         Dim dbs As Connection
         Dim rs As Recordset
         Dim sql As String = ""
-        Dim rc As Boolean = False
 
         dc_deleteSendRireki = False
 
@@ -573,7 +566,6 @@ EXCEPTION:
         Dim dbs As Connection
         Dim rs As Recordset
         Dim sql As String = ""
-        Dim rc As Boolean = False
 
         dc_isClose = False
 
@@ -618,7 +610,6 @@ EXCEPTION:
     Public Function dc_getUsers(ByRef user As ArrayList) As Int32
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
         Dim sql As String = ""
         Dim stuser As String
         Dim stnick As String
@@ -692,10 +683,7 @@ EXCEPTION:
     Public Function dc_saveUser(ByVal szuser As String) As Boolean
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
-        Dim ymd As String
         Dim sql As String = ""
-        Dim rc As Boolean = False
 
         dc_saveUser = False
 
@@ -731,7 +719,6 @@ EXCEPTION:
     Public Function dc_getUserNickname(ByRef user As String) As String
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
         Dim sql As String = ""
         Dim stnick As String
         Dim rc As Boolean = False
@@ -780,10 +767,7 @@ EXCEPTION:
     Public Function dc_saveUserNickname(ByVal szuser As String, ByVal sznickname As String) As Boolean
         Dim dbs As Connection
         Dim rs As Recordset
-        Dim cnt As Int32 = 0
-        Dim ymd As String
         Dim sql As String = ""
-        Dim rc As Boolean = False
 
         dc_saveUserNickname = False
 

@@ -1199,7 +1199,7 @@ L0:
     ''' of fields found when no is past the end (buf is then "").
     ''' </summary>
     Function Cmn_GetStringCSV(ByVal str As String, ByRef buf As String, ByVal no As Integer, ByVal sep As String) As Integer
-        Dim i, j, n As Integer
+        Dim j, n As Integer
         Dim s As String
         Dim b_c As Boolean
 
@@ -1334,7 +1334,7 @@ L0:
         Return buf
     End Function
     Function Cmn_GetLineStrings(ByVal str As String, ByRef buf As String, ByVal size As Integer, ByVal line As Integer) As Integer
-        Dim i, n, j, s As Integer
+        Dim j, s As Integer
         Dim ptr As String
 
         buf = "" : s = 1 : j = 1
