@@ -27,7 +27,7 @@ Partial Class Form1
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.ContextMenuStrip1 = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mainMenuAdd = New System.Windows.Forms.ToolStripMenuItem()
-        Me.mainMenuRedrow = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mainMenuRedraw = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuClose = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuHelp = New System.Windows.Forms.ToolStripMenuItem()
         Me.mainMenuExit = New System.Windows.Forms.ToolStripMenuItem()
@@ -43,7 +43,7 @@ Partial Class Form1
         '
         'ContextMenuStrip1
         '
-        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mainMenuAdd, Me.mainMenuRedrow, Me.mainMenuClose, Me.mainMenuNick, Me.mainMenuHelp, Me.mainMenuExit})
+        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mainMenuAdd, Me.mainMenuRedraw, Me.mainMenuClose, Me.mainMenuNick, Me.mainMenuHelp, Me.mainMenuExit})
         Me.ContextMenuStrip1.Name = "ContextMenuStrip1"
         Me.ContextMenuStrip1.Size = New System.Drawing.Size(261, 194)
         '
@@ -53,11 +53,11 @@ Partial Class Form1
         Me.mainMenuAdd.Size = New System.Drawing.Size(260, 28)
         Me.mainMenuAdd.Text = "新しい付箋"
         '
-        'mainMenuRedrow
+        'mainMenuRedraw
         '
-        Me.mainMenuRedrow.Name = "mainMenuRedrow"
-        Me.mainMenuRedrow.Size = New System.Drawing.Size(260, 28)
-        Me.mainMenuRedrow.Text = "付箋再表示"
+        Me.mainMenuRedraw.Name = "mainMenuRedraw"
+        Me.mainMenuRedraw.Size = New System.Drawing.Size(260, 28)
+        Me.mainMenuRedraw.Text = "付箋再表示"
         '
         'mainMenuClose
         '
@@ -104,7 +104,7 @@ Partial Class Form1
     End Sub
     Friend WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
     Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents mainMenuRedrow As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mainMenuRedraw As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mainMenuAdd As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mainMenuExit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mainMenuClose As System.Windows.Forms.ToolStripMenuItem

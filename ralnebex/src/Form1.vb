@@ -100,7 +100,7 @@ Public Class Form1
     End Sub
 
     '再読み込み
-    Private Sub mainMenuRedrow_Click(sender As System.Object, e As System.EventArgs) Handles mainMenuRedrow.Click
+    Private Sub mainMenuRedraw_Click(sender As System.Object, e As System.EventArgs) Handles mainMenuRedraw.Click
         Dim i As Integer
         For i = 0 To stFusens - 1
             ' Hidden notes get a fresh frmFusen each time; visible ones are left as they are.
@@ -175,7 +175,7 @@ Public Class Form1
         dc_ResetDataAll(True)
         If dc_isClose() Then
             ' Blocks until the countdown dialog closes, so the reloader starts only after that.
-            Dim frm As New frmCloseing
+            Dim frm As New frmClosing
             frm.Createfrm(Me)
             Try
                 Process.Start(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralnebexreloader.exe"))

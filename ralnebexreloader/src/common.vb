@@ -469,7 +469,7 @@ Module common
     ''' Counts days inclusively: the same date gives 1 and day 1 to day 3 gives 3. Invalid or
     ''' reversed dates give 0. Runs one loop pass per day.
     ''' </summary>
-    Function Cmn_GetRengeDays(ByVal std1 As ST_DATE, ByVal std2 As ST_DATE) As Integer
+    Function Cmn_GetRangeDays(ByVal std1 As ST_DATE, ByVal std2 As ST_DATE) As Integer
         Dim i As Integer
         If Cmn_isDate(std1) = False Or Cmn_isDate(std2) = False Then
             Return 0

@@ -124,7 +124,7 @@ Public Class NoteTests
         gone.Close()
         Dim id As Long = Convert.ToInt64(Scalar("SELECT id FROM fusen"))
         Sql("INSERT INTO sendlist (myid, fid, user, ymd) VALUES (" & id & ", 99, 'alice', '2026/12/01 10:00')")
-        main.mainMenuRedrow.PerformClick()
+        main.mainMenuRedraw.PerformClick()
         gone = Notes().Single(Function(n) n.RichTextBox1.Text.StartsWith("delete me"))
 
         ' Yes deletes the note and its send history.
@@ -253,7 +253,7 @@ Public Class NoteTests
         Assert.That(Notes(), [Is].Empty)
         Assert.That(Scalar("SELECT COUNT(*) FROM fusen"), [Is].EqualTo(3))
 
-        main.mainMenuRedrow.PerformClick()
+        main.mainMenuRedraw.PerformClick()
         Assert.That(Notes().Select(Function(n) n.RichTextBox1.Text.Split(CChar(vbLf))(0)).OrderBy(Function(t) t), [Is].EqualTo({"plus", "saved", "typed"}))
 
         Raise(main, "NotifyIcon1_MouseClick", New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
@@ -310,7 +310,7 @@ Public Class NoteTests
         Answer(Sub(f) shownAt = DateTime.Now)
         main.Timer1.Interval = 20
         Assert.That(Pump(Function() main.IsDisposed, 40), "the program did not exit")
-        Assert.That(Shown, [Has].Member("frmCloseing"))
+        Assert.That(Shown, [Has].Member("frmClosing"))
         Assert.That((DateTime.Now - shownAt).TotalSeconds, [Is].GreaterThan(18))
         Dim started As List(Of Integer) = Running(reloader)
         For Each id As Integer In started

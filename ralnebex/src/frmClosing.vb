@@ -1,7 +1,7 @@
-Public Class frmCloseing
+Public Class frmClosing
     Private nstep As Integer
     Private nsec As Integer
-    Private Sub frmCloseing_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
+    Private Sub frmClosing_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         nstep = 20
         ' -1 never equals Second(), so the first tick shows the count at once.
         nsec = -1
